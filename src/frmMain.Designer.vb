@@ -1,0 +1,49 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents StatusStrip1 As StatusStrip
+    Friend WithEvents StsStrip1 As ToolStripStatusLabel
+    Friend WithEvents btnClear As Button
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents ファイルFToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents OpenOToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents OverWriteSToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents SaveAsToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As ToolStripSeparator
+    Friend WithEvents CloseToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents chkAutoSave As CheckBox
+    Private WithEvents txtThread As TextBox
+    Friend WithEvents txtSearch As TextBox
+    Friend WithEvents Label1 As Label
+    Friend WithEvents btnSearch As Button
+    Friend WithEvents tbctl As TabControl
+    Friend WithEvents tbpg1 As TabPage
+    Friend WithEvents tbpg2 As TabPage
+    Friend WithEvents Label3 As Label
+    Friend WithEvents txtThreadName As TextBox
+    Friend WithEvents Label2 As Label
+    Friend WithEvents rtxtWResult As RichTextBox
+    Friend WithEvents txtSavePath As TextBox
+    Friend WithEvents Label4 As Label
+    Friend WithEvents btnDirOpen As Button
+    Friend WithEvents ProgressBar1 As ProgressBar
+    Friend WithEvents ProgressBar2 As ProgressBar
+    Friend WithEvents treeVwExp As TreeView
+    Friend WithEvents Button2 As Button
+    Friend WithEvents Button1 As Button
+    Friend WithEvents 設定ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents フォントToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FontDialog1 As FontDialog
+    Friend WithEvents ColorDialog1 As ColorDialog
+    Friend WithEvents spcMain As SplitContainer
+    Friend WithEvents 背景色ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ContextMenuStrip1 As ContextMenuStrip
+    Friend WithEvents 開くToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 削除ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents リネームToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 削除設定ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents 物理削除ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ゴミ箱移動ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents フォルダ作成ToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents フォルダに移動ToolStripMenuItem As ToolStripMenuItem
+End Class
