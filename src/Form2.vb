@@ -11,6 +11,8 @@ Public Class Form2
     Public fm2Msg1 As String
     Public fm2Msg2 As String
     Public fm2Msg3 As String
+    ' 登録キー（frmMain の起動時チェックも同じ値を使う）
+    Public Const REGIST_KEY As String = "138463015868217139"
 
     Private Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
         ' Closes the form without saving anything.
@@ -27,11 +29,11 @@ Public Class Form2
             MsgBox(fm2Msg1, 0)
             Exit Sub
         Else
-            If txtRegistKey.Text <> "138463015868217139" Then
+            If txtRegistKey.Text <> REGIST_KEY Then
                 MsgBox(fm2Msg2, 0)
                 Exit Sub
             End If
-            If txtRegistKey.Text = "138463015868217139" Then
+            If txtRegistKey.Text = REGIST_KEY Then
                 Ini.WriteProfileString("Settings", "RegKey", txtRegistKey.Text)
                 txtRegistKey.Enabled = False
                 btnRegist.Enabled = False

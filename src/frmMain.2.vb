@@ -668,9 +668,9 @@ Partial Class frmMain
         ' 
         ' dgvwWeb
         ' 
-        dgvwWeb.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
         dgvwWeb.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
         dgvwWeb.Columns.AddRange(New DataGridViewColumn() {bbsName, fileName, numberOfPosts, numberOfPostsAdd, status, webUrl})
+        dgvwWeb.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
         dgvwWeb.Location = New Point(10, 68)
         dgvwWeb.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
         dgvwWeb.Name = "dgvwWeb"

@@ -1,0 +1,94 @@
+Imports System.Reflection
+Imports System.Text
+
+' WinForms tests share one UI thread's forms and the ini beside the test host: run them one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Friend Module TestKit
+    Public ReadOnly ExeDir As String = Path.GetDirectoryName(Application.ExecutablePath)
+    Public ReadOnly IniPath As String = Path.Combine(ExeDir, Path.GetFileNameWithoutExtension(Application.ExecutablePath) & ".ini")
+    Public ReadOnly JsonPath As String = Path.Combine(ExeDir, "bbsInfo.json")
+
+    Public Function NewDir() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "5chtest_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    Public Function Sjis() As Encoding
+        Return Encoding.GetEncoding("shift_jis")
+    End Function
+
+    ' A dl.thread page in UTF-8: one post per (name, body).
+    Public Function DlThreadPage(title As String, ParamArray bodies As String()) As String
+        Dim sb As New StringBuilder("<html><head><meta charset=""UTF-8""><title>" & title & " - 5ちゃんねる掲示板</title></head><body><dl class=""thread"">")
+        For i As Integer = 0 To bodies.Length - 1
+            sb.Append($"<dt>{i + 1} ：名無しさん：2024/01/02(火) 10:0{i}:00.00 ID:id{i}</dt><dd> {bodies(i)} </dd>" & vbLf)
+        Next
+        Return sb.Append("</dl></body></html>").ToString()
+    End Function
+
+    ' Writes a page; the encoding is the one its meta charset names.
+    Public Function WritePage(dir As String, name As String, html As String, Optional enc As Encoding = Nothing) As String
+        Dim p As String = Path.Combine(dir, name)
+        File.WriteAllText(p, html, If(enc, New UTF8Encoding(False)))
+        Return p
+    End Function
+
+    ' A fresh main form on a clean ini, shown so that its Load runs.
+    Public Function OpenMain(Optional ini As String = Nothing) As _5chLogChanger.frmMain
+        File.Delete(IniPath)
+        If ini IsNot Nothing Then File.WriteAllText(IniPath, ini)
+        File.WriteAllText(JsonPath, "[]")
+        Dim f As New _5chLogChanger.frmMain()
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    Public Function Field(target As Object, name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
+    End Function
+
+    Public Function Run(target As Object, name As String, ParamArray args As Object()) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
+    End Function
+End Module
+
+''' <summary>
+''' Answers every modal dialog the code opens while it lives: records its text, types answer
+''' into its text box, and accepts it (Yes / OK). onModal may drive a dialog itself instead.
+''' </summary>
+Friend Class DialogAnswerer
+    Implements IDisposable
+    Public ReadOnly Texts As New List(Of String)
+    Private ReadOnly answer As String
+    Private ReadOnly onModal As Action(Of Form)
+    Private ReadOnly seen As New HashSet(Of Form)
+    Private WithEvents tmr As New Timer With {.Interval = 50}
+
+    Public Sub New(Optional answer As String = "", Optional onModal As Action(Of Form) = Nothing)
+        Me.answer = answer
+        Me.onModal = onModal
+        tmr.Start()
+    End Sub
+
+    Private Sub tmr_Tick(sender As Object, e As EventArgs) Handles tmr.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Modal OrElse Not seen.Add(f) Then Continue For
+            Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Texts.Add(If(msg Is Nothing, f.Text, CStr(msg.GetValue(f))))
+            If onModal IsNot Nothing AndAlso msg Is Nothing Then
+                onModal(f)
+                Continue For
+            End If
+            Dim boxes = f.Controls.OfType(Of TextBox)().ToList()
+            boxes.ForEach(Sub(b) b.Text = answer)
+            f.DialogResult = If(boxes.Count > 0, DialogResult.OK, DialogResult.Yes)
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        tmr.Dispose()
+    End Sub
+End Class
