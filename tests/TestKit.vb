@@ -46,6 +46,52 @@ Friend Module TestKit
         Return f
     End Function
 
+    ''' <summary>
+    ''' Serves pages (path → bytes) over plain HTTP on 127.0.0.1 until disposed; any other path
+    ''' answers 404. The User-Agent of the last request lands in lastAgent(0).
+    ''' </summary>
+    Public Function Serve(pages As Dictionary(Of String, Byte()), ByRef baseUrl As String, Optional lastAgent As String() = Nothing) As IDisposable
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        baseUrl = $"http://127.0.0.1:{CType(listener.LocalEndpoint, Net.IPEndPoint).Port}"
+        Dim loopThread As New Threading.Thread(
+            Sub()
+                Try
+                    While True
+                        Using client = listener.AcceptTcpClient(), stream = client.GetStream()
+                            Dim head As String = ""
+                            While Not head.Contains(vbCrLf & vbCrLf)
+                                head &= ChrW(stream.ReadByte())
+                            End While
+                            Dim agent = Text.RegularExpressions.Regex.Match(head, "User-Agent: (.*)\r")
+                            If lastAgent IsNot Nothing Then lastAgent(0) = agent.Groups(1).Value
+                            Dim body As Byte() = Nothing
+                            Dim found As Boolean = pages.TryGetValue(head.Split(" "c)(1), body)
+                            body = If(found, body, {})
+                            Dim status As Byte() = Text.Encoding.ASCII.GetBytes(
+                                $"HTTP/1.1 {If(found, "200 OK", "404 Not Found")}{vbCrLf}Content-Length: {body.Length}{vbCrLf}Connection: close{vbCrLf}{vbCrLf}")
+                            stream.Write(status, 0, status.Length)
+                            stream.Write(body, 0, body.Length)
+                        End Using
+                    End While
+                Catch
+                End Try
+            End Sub) With {.IsBackground = True}
+        loopThread.Start()
+        Return New StopListening(listener)
+    End Function
+
+    Private Class StopListening
+        Implements IDisposable
+        Private ReadOnly listener As Net.Sockets.TcpListener
+        Sub New(listener As Net.Sockets.TcpListener)
+            Me.listener = listener
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            listener.Stop()
+        End Sub
+    End Class
+
     Public Function Field(target As Object, name As String) As Object
         Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
     End Function
