@@ -35,12 +35,13 @@ Friend Module TestKit
         Return p
     End Function
 
-    ' A fresh main form on a clean ini, shown so that its Load runs.
+    ' A fresh main form on a clean ini: the default instance, as the start makes it, shown so
+    ' that its Load runs.
     Public Function OpenMain(Optional ini As String = Nothing) As _5chLogChanger.frmMain
         File.Delete(IniPath)
         If ini IsNot Nothing Then File.WriteAllText(IniPath, ini)
         File.WriteAllText(JsonPath, "[]")
-        Dim f As New _5chLogChanger.frmMain()
+        Dim f As _5chLogChanger.frmMain = _5chLogChanger.My.MyProject.Forms.frmMain
         f.Show()
         Application.DoEvents()
         Return f
@@ -92,8 +93,11 @@ Friend Module TestKit
         End Sub
     End Class
 
+    ' A private field, or a private WithEvents control, of the form.
     Public Function Field(target As Object, name As String) As Object
-        Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim prop As PropertyInfo = target.GetType().GetProperty(name, flags)
+        Return If(prop IsNot Nothing, prop.GetValue(target), target.GetType().GetField(name, flags).GetValue(target))
     End Function
 
     Public Function Run(target As Object, name As String, ParamArray args As Object()) As Object
