@@ -77,10 +77,10 @@ Partial Public Class frmMain
 
     Private Function AddFolderNode(ByVal nodes As TreeNodeCollection, ByVal folderPath As String) As TreeNode
         Dim node As TreeNode = nodes.Add(folderPath, New DirectoryInfo(folderPath).Name, 0, 1)
-        For Each subFolder As String In Directory.GetDirectories(folderPath)
+        For Each subFolder As String In Directory.GetDirectories(folderPath).OrderBy(Function(p) p)
             AddFolderNode(node.Nodes, subFolder)
         Next
-        For Each logFile As String In Directory.GetFiles(folderPath, "*.txt")
+        For Each logFile As String In Directory.GetFiles(folderPath, "*.txt").OrderBy(Function(p) p)
             node.Nodes.Add(logFile, Path.GetFileName(logFile), 2, 2)
         Next
         Return node
