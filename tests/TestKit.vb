@@ -107,7 +107,7 @@ End Module
 
 ''' <summary>
 ''' Answers every modal dialog the code opens while it lives: records its text, types answer
-''' into its text box, and accepts it (Yes / OK). onModal may drive a dialog itself instead.
+''' (when given) into its text box, and accepts it. onModal may drive a dialog itself instead.
 ''' </summary>
 Friend Class DialogAnswerer
     Implements IDisposable
@@ -117,7 +117,7 @@ Friend Class DialogAnswerer
     Private ReadOnly seen As New HashSet(Of Form)
     Private WithEvents tmr As New Timer With {.Interval = 50}
 
-    Public Sub New(Optional answer As String = "", Optional onModal As Action(Of Form) = Nothing)
+    Public Sub New(Optional answer As String = Nothing, Optional onModal As Action(Of Form) = Nothing)
         Me.answer = answer
         Me.onModal = onModal
         tmr.Start()
@@ -132,9 +132,12 @@ Friend Class DialogAnswerer
                 onModal(f)
                 Continue For
             End If
-            Dim boxes = f.Controls.OfType(Of TextBox)().ToList()
-            boxes.ForEach(Sub(b) b.Text = answer)
-            f.DialogResult = If(boxes.Count > 0, DialogResult.OK, DialogResult.Yes)
+            If answer IsNot Nothing Then f.Controls.OfType(Of TextBox)().ToList().ForEach(Sub(b) b.Text = answer)
+            If f.AcceptButton IsNot Nothing Then
+                f.AcceptButton.PerformClick()
+            Else
+                f.DialogResult = DialogResult.Yes
+            End If
         Next
     End Sub
 
