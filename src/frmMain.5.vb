@@ -128,6 +128,10 @@ Partial Public Class frmMain
                 If bbsInfo.numberOfPosts >= 1000 Then
                     Continue For
                 End If
+                ' ダウンロード失敗は DL_Error の status のまま残す
+                If bbsInfo.status.StartsWith("DL_Error") Then
+                    Continue For
+                End If
 
                 Dim tgrFile As String = itemCount.ToString("D4") & ".txt"
                 Dim wrkFilePath As String = Path.Combine(wrkPath, tgrFile)

@@ -129,7 +129,8 @@ Friend Class DialogAnswerer
             Dim msg As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Texts.Add(If(msg Is Nothing, f.Text, CStr(msg.GetValue(f))))
             If onModal IsNot Nothing AndAlso msg Is Nothing Then
-                onModal(f)
+                ' after this tick returns, so that the timer can answer the dialogs it opens
+                f.BeginInvoke(onModal, f)
                 Continue For
             End If
             If answer IsNot Nothing Then f.Controls.OfType(Of TextBox)().ToList().ForEach(Sub(b) b.Text = answer)
