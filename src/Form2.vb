@@ -16,7 +16,7 @@ Public Class Form2
 
     Private Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
         ' Closes the form without saving anything.
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub btnRegist_Click(sender As Object, e As EventArgs) Handles btnRegist.Click

@@ -247,6 +247,8 @@ Partial Public Class frmMain
 
     Private Sub registKey_Click(sender As Object, e As EventArgs) Handles registKey.Click
         Form2.ShowDialog(Me)
+        ' 次回は新しいフォームで開く
+        Form2.Dispose()
     End Sub
 
     '**************************************************************
@@ -382,8 +384,13 @@ Partial Public Class frmMain
     ' ログフォルダのツリーとメニュー
     '**************************************************************
 
+    ' DrawMode が OwnerDrawText なので、名前（選択中は反転色）をここで描く
     Private Sub treeVwExp_DrawNode(sender As Object, e As DrawTreeNodeEventArgs) Handles treeVwExp.DrawNode
-        e.DrawDefault = True
+        Dim isSelected As Boolean = (e.State And TreeNodeStates.Selected) <> 0
+        If isSelected Then
+            e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds)
+        End If
+        TextRenderer.DrawText(e.Graphics, e.Node.Text, treeVwExp.Font, e.Bounds, If(isSelected, SystemColors.HighlightText, treeVwExp.ForeColor), TextFormatFlags.VerticalCenter)
     End Sub
 
     Private Sub ContextMenuStrip1_Opening(sender As Object, e As CancelEventArgs) Handles ContextMenuStrip1.Opening

@@ -31,7 +31,7 @@ Public Class PatrolTests
                     form2.btnRegist.PerformClick()
                     form2.txtRegistKey.Text = "123"
                     form2.btnRegist.PerformClick()
-                    form2.Close()
+                    form2.btnBack.PerformClick()
                 End Sub)
                 f.registKey.PerformClick()
                 Assert.Equal({"License", "登録キーを入力して下さい。", "登録キーが違います。"}, answer.Texts)
