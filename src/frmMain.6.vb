@@ -338,8 +338,9 @@ Partial Public Class frmMain
             MsgBox("対象スレッドに一致するログがありません。")
             Return
         End If
-        txtThreadName.AutoCompleteCustomSource.Add(txtThreadName.Text)
-        txtSearch.AutoCompleteCustomSource.Add(txtSearch.Text)
+        For Each box As TextBox In {txtThreadName, txtSearch}
+            If Not box.AutoCompleteCustomSource.Contains(box.Text) Then box.AutoCompleteCustomSource.Add(box.Text)
+        Next
 
         FormCtl(False)
         rtxtWResult.Clear()
