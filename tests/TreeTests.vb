@@ -19,7 +19,11 @@ Public Class TreeTests
 
     ' Right-click: the menu opens on the node under the pointer.
     Private Shared Function OpenMenuOn(f As frmMain, n As TreeNode) As Boolean
-        Cursor.Position = f.treeVwExp.PointToScreen(New Point(n.Bounds.X + 2, n.Bounds.Y + 2))
+        Return OpenMenuAt(f, New Point(n.Bounds.X + 2, n.Bounds.Y + 2))
+    End Function
+
+    Private Shared Function OpenMenuAt(f As frmMain, p As Point) As Boolean
+        Cursor.Position = f.treeVwExp.PointToScreen(p)
         Dim e As New CancelEventArgs()
         Run(f, "ContextMenuStrip1_Opening", f.ContextMenuStrip1, e)
         Return Not e.Cancel
@@ -44,10 +48,7 @@ Public Class TreeTests
             Assert.True(f.削除ToolStripMenuItem.Enabled)
             Assert.True(OpenMenuOn(f, root))
             Assert.False(f.リネームToolStripMenuItem.Enabled Or f.削除ToolStripMenuItem.Enabled)
-            Cursor.Position = f.treeVwExp.PointToScreen(New Point(5, f.treeVwExp.ClientSize.Height - 5))
-            Dim e As New CancelEventArgs()
-            Run(f, "ContextMenuStrip1_Opening", f.ContextMenuStrip1, e)
-            Assert.True(e.Cancel)
+            Assert.False(OpenMenuAt(f, New Point(5, f.treeVwExp.ClientSize.Height - 5)))
         Finally
             f.Close()
         End Try
