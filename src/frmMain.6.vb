@@ -461,9 +461,9 @@ Partial Public Class frmMain
         If MsgBox(DeletionMsg & vbCrLf & targetPath, MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Return
         Dim recycle As RecycleOption = If(gMovetoTrashFlg = 1, RecycleOption.SendToRecycleBin, RecycleOption.DeletePermanently)
         If Directory.Exists(targetPath) Then
-            My.Computer.FileSystem.DeleteDirectory(targetPath, UIOption.OnlyErrorDialogs, recycle)
+            FileIO.FileSystem.DeleteDirectory(targetPath, UIOption.OnlyErrorDialogs, recycle)
         Else
-            My.Computer.FileSystem.DeleteFile(targetPath, UIOption.OnlyErrorDialogs, recycle)
+            FileIO.FileSystem.DeleteFile(targetPath, UIOption.OnlyErrorDialogs, recycle)
         End If
         TreeSettingUpd(Path.GetDirectoryName(targetPath))
     End Sub

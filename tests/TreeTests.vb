@@ -96,6 +96,13 @@ Public Class TreeTests
             End Using
             Assert.False(Directory.Exists(subDir))
             Assert.Empty(f.treeVwExp.Nodes.Find(subDir, True))
+
+            f.treeVwExp.SelectedNode = Node(f, d)
+            Using New DialogAnswerer()
+                f.削除ToolStripMenuItem.PerformClick()
+            End Using
+            Assert.False(File.Exists(d))
+            Assert.Empty(f.treeVwExp.Nodes.Find(d, True))
         Finally
             f.Close()
         End Try
