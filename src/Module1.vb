@@ -127,7 +127,7 @@ Module Module1
             RegexOptions.IgnoreCase Or RegexOptions.Singleline
         )
         Dim multiNewLine As New Regex("(\r\n|\r|\n){3,}", RegexOptions.Singleline) ' 3行以上を詰める
-        Dim trailingSpaces As New Regex("(?m)[ \t　\u00A0]+$", RegexOptions.Multiline)
+        Dim trailingSpaces As New Regex("(?m)[ \t　\u00A0]+(?=\r?$)", RegexOptions.Multiline)
         ' This keeps only the anchor from a fragment like >5">>>5, which becomes >>5.
         Dim hideAnchorRegex As New Regex(
             ">\s*\d+""\s*>\s*(>>>?\d+)",
@@ -667,7 +667,7 @@ Module Module1
                     ' and the page mentions threadview_response.
                     If itest.Count = 0 AndAlso Regex.IsMatch(wkOrginalUtf8, "(?is)\bthreadview_response\b", RegexOptions.IgnoreCase Or RegexOptions.Singleline) Then
                         Dim newCommentRegex As New Regex(
-                            "(?is)<li\b[^>]*\bid=""res_(?<mnumber>\d+)""[^>]*\bclass=""[^""]*\bthreadview_response\b[^""]*""[^>]*>[\s\S]*?(?:<div\b[^>]*\bclass=""threadview_response_info""[^>]*>(?<mhead>[\s\S]*?)</div>)?[\s\S]*?<div\b[^>]*\bclass=""threadview_response_body""[^>]*>(?<minfo>[\s\S]*?)</div>[\s\S]*?(?:ID:(?<mid>[^<\s]+))?[\s\S]*?</li>",
+                            "(?is)<li\b[^>]*\bid=""res_(?<mnumber>\d+)""[^>]*\bclass=""[^""]*\bthreadview_response\b[^""]*""[^>]*>[\s\S]*?(?:<div\b[^>]*\bclass=""threadview_response_info""[^>]*>(?<mhead>[\s\S]*?)</div>)?[\s\S]*?<div\b[^>]*\bclass=""threadview_response_body""[^>]*>(?<minfo>[\s\S]*?)</div>(?:(?:(?!</li>)[\s\S])*?ID:(?<mid>[^<\s]+))?[\s\S]*?</li>",
                             RegexOptions.IgnoreCase Or RegexOptions.Singleline,
                             TimeSpan.FromSeconds(15)
                         )
@@ -797,7 +797,7 @@ Module Module1
 
                 ElseIf boardType = "ITEST" Then
                     Dim itestCommentRegex As New Regex(
-                        "(?is)<li\s+id=""res_(?<mnumber>\d+)""[^>]*class=""threadview_response[^""]*""[^>]*>[\s\S]*?(?:<div\b[^>]*class=""threadview_response_info""[^>]*>(?<mhead>[\s\S]*?)</div>)?[\s\S]*?<div\b[^>]*class=""threadview_response_body""[^>]*>(?<minfo>[\s\S]*?)</div>[\s\S]*?(?:ID:(?<mid>[^<\s]+))?[\s\S]*?</li>",
+                        "(?is)<li\s+id=""res_(?<mnumber>\d+)""[^>]*class=""threadview_response[^""]*""[^>]*>[\s\S]*?(?:<div\b[^>]*class=""threadview_response_info""[^>]*>(?<mhead>[\s\S]*?)</div>)?[\s\S]*?<div\b[^>]*class=""threadview_response_body""[^>]*>(?<minfo>[\s\S]*?)</div>(?:(?:(?!</li>)[\s\S])*?ID:(?<mid>[^<\s]+))?[\s\S]*?</li>",
                         RegexOptions.IgnoreCase Or RegexOptions.Singleline,
                         TimeSpan.FromSeconds(15)
                     )
@@ -876,7 +876,7 @@ Module Module1
                     ' end with a newline directly before </dd>. The second is <dt>N：, with a bold
                     ' name and a timestamp. The ID is always empty for this layout.
                     Dim oldPostRegex As New Regex(
-                        "(?is)(((?<=<dt><a name="""")(?<mnumber>\d+)(?="""">)[\s\S]*?(?<=名前：)[\s\S]*?<b>(?<mname>.*?)(?=</b>)[\s\S]*?(?<=投稿日： )(?<mdate>.*?)(?=<br></dt>)[\s\S]*?(?<=<dd>)(?<minfo>.*?)(?=\r?\n</dd>))|(<dt>\s*(?<mnumber>\d+)\s*：[\s\S]*?<b>(?<mname>[\s\S]*?)</b>[\s\S]*?：\s*(?<mdate>\d{4}/\d{2}/\d{2}\([^)]+\)\s+\d{2}:\d{2}:\d{2}(?:\.\d+)?)[\s\S]*?</dt>\s*<dd>(?<minfo>[\s\S]*?)</dd>))",
+                        "(?is)(((?<=<dt><a name="")(?<mnumber>\d+)(?="">)[\s\S]*?(?<=名前：)[\s\S]*?<b>(?<mname>.*?)(?=</b>)[\s\S]*?(?<=投稿日： )(?<mdate>.*?)(?=<br></dt>)[\s\S]*?(?<=<dd>)(?<minfo>.*?)(?=\r?\n</dd>))|(<dt>\s*(?<mnumber>\d+)\s*：[\s\S]*?<b>(?<mname>[\s\S]*?)</b>[\s\S]*?：\s*(?<mdate>\d{4}/\d{2}/\d{2}\([^)]+\)\s+\d{2}:\d{2}:\d{2}(?:\.\d+)?)[\s\S]*?</dt>\s*<dd>(?<minfo>[\s\S]*?)</dd>))",
                         RegexOptions.IgnoreCase Or RegexOptions.Singleline,
                         TimeSpan.FromSeconds(15)
                     )

@@ -214,12 +214,6 @@ Partial Public Class frmMain
             selectedIndex = dgvwWeb.SelectedRows(0).Index
         End If
 
-        ' 最大行数に達しているかを確認する
-        If dgvwWeb.Rows.Count >= 99999 Then
-            MessageBox.Show("行数が99999に達しているため、これ以上新規追加できません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Exit Sub
-        End If
-
         FormCtl(False)
 
         Dim inputThreadUrl As String = txtWebUrl.Text.Trim
@@ -246,8 +240,8 @@ Partial Public Class frmMain
             End If
         End If
 
-        ' スレURLの正規化
-        inputThreadUrl = NormalizeThreadUrl(inputThreadUrl)
+        ' スレURLの正規化（選択行に登録済みのURLはそのまま使う）
+        If selectedIndex < 0 OrElse Not inputThreadUrl.Equals(CStr(dgvwWeb.Rows(selectedIndex).Cells("webUrl").Value), StringComparison.OrdinalIgnoreCase) Then inputThreadUrl = NormalizeThreadUrl(inputThreadUrl)
 
         ' URLの形式が正しいかどうかを検証する
         Dim uriResult As Uri = Nothing
@@ -281,6 +275,12 @@ Partial Public Class frmMain
 
         ' すでに存在するWebURLでない場合、新しい行を追加する
         If Not urlExists Then
+            ' 最大行数に達しているかを確認する
+            If dgvwWeb.Rows.Count >= 99999 Then
+                MessageBox.Show("行数が99999に達しているため、これ以上新規追加できません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                FormCtl(True)
+                Exit Sub
+            End If
             Dim newRowIndex As Integer = dgvwWeb.Rows.Add()
             dgvwWeb.Rows(newRowIndex).Cells("webUrl").Value = inputThreadUrl
             dgvwWeb.Rows(newRowIndex).Cells("bbsName").Value = inputBBsName
@@ -512,8 +512,8 @@ Partial Public Class frmMain
             reason = "allLinesが空"
             Return False
         End If
-        ' フルテキスト化
-        Dim textAll As String = String.Join(vbLf, allLines)
+        ' フルテキスト化（全角数字は半角にする）
+        Dim textAll As String = String.Join(vbLf, allLines).Normalize(System.Text.NormalizationForm.FormKC)
         ' 旧フォーマット: 取得件数：123
         Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(textAll, "取得件数\s*[：:]\s*(\d+)", System.Text.RegularExpressions.RegexOptions.Singleline)
         If m.Success Then

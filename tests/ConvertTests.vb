@@ -37,6 +37,21 @@ Public Class ConvertMoreTests
     End Sub
 
     <Fact>
+    Public Sub RegularExp_OldAnchorHeadersAndIdAfterMarkup_GivePostsNamesAndIds()
+        Dim old As String = "<html><head><meta charset=""UTF-8""><title>旧スレ</title></head><body><dl>" &
+            "<dt><a name=""1"">1</a> 名前：<b>名無し</b> 投稿日： 2024/01/02(火) 10:00:00<br></dt><dd>旧本文" & vbLf & "二行目" & vbLf & "</dd>" & vbLf & "</dl></body></html>"
+        Dim lines As String() = Module1.regularExp(WritePage(NewDir(), "o.html", old)).Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Equal({"1 名前：@名無し@投稿日：2024/01/02(火) 10:00:00", "旧本文", "二行目"}, lines.Skip(2).Take(3))
+
+        Dim newLayout As String = "<html><head><meta charset=""UTF-8""><title>新スレ</title></head><body><ul>" &
+            "<li id=""res_1"" class=""threadview_response""><div class=""threadview_response_info"">1 名無し 2024/01/02(火) 10:00:00</div><div class=""threadview_response_body"">本文一</div><span class=""uid"">ID:abc</span></li>" &
+            "<li id=""res_2"" class=""threadview_response""><div class=""threadview_response_info"">2 名無し 2024/01/02(火) 10:01:00</div><div class=""threadview_response_body"">本文二</div></li></ul></body></html>"
+        Dim log As String = Module1.regularExp(WritePage(NewDir(), "n.html", newLayout))
+        Assert.Contains("1 名前：@名無し@投稿日：2024/01/02(火) 10:00:00 abc" & vbCrLf, log)
+        Assert.Contains("2 名前：@名無し@投稿日：2024/01/02(火) 10:01:00" & vbCrLf, log)
+    End Sub
+
+    <Fact>
     Public Sub HtmlRead_WritesSameBaseNameTxtInShiftJis()
         Dim dir As String = NewDir()
         Dim page As String = WritePage(dir, "0001.html", DlThreadPage("スレ", "本文"))

@@ -121,6 +121,11 @@ Public Class PatrolTests
             Assert.Equal("https://egg.5ch.net/test/read.cgi/board/1234567890/?v=pc", saved.webUrl)
             Assert.Equal("mylog", saved.fileName)
             Assert.Equal(saved.webUrl, f.dgvwWeb.Rows(0).Cells("webUrl").Value)
+
+            ' updating the selected row keeps its stored URL and adds no row
+            f.txtFileName.Text = "renamed"
+            f.btnJsonUpd.PerformClick()
+            Assert.Equal({"renamed"}, clsJson.bbsInfo.ReadJson(JsonPath).Select(Function(b) b.fileName))
         Finally
             f.Close()
         End Try
