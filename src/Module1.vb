@@ -21,8 +21,8 @@ Module Module1
         Dim wkEuc As System.Text.Encoding = System.Text.Encoding.GetEncoding("EUC-JP")
         Dim wkUtf As System.Text.Encoding = System.Text.Encoding.UTF8
 
-        Dim wkOrginalStr As String = ""
-        Dim wkOrginalUtf8 As String = ""
+        Dim wkOriginalStr As String = ""
+        Dim wkHtml As String = ""
         Dim wkCharset As String = ""
         Dim wkTitle As String = ""
         Dim pageMaxNumber As Integer = 0
@@ -33,19 +33,19 @@ Module Module1
             ' The first read always uses Shift_JIS, with a byte order mark taking precedence. A
             ' meta charset declaration is plain ASCII, so it can be found whatever the real
             ' encoding is.
-            wkOrginalStr = reader.ReadToEnd()
+            wkOriginalStr = reader.ReadToEnd()
         End Using
 
         ' <meta ...> から charset 判定
         Dim metaCharsetRegex As New Regex(
-            "(?is)<meta[^>]+charset\s*=\s*[""']?(?<mcharaset1>[^""'>\s;]+)|<meta[^>]+content\s*=\s*[""'][^""']*charset\s*=\s*(?<mcharaset2>[^""'>\s;]+)",
+            "(?is)<meta[^>]+charset\s*=\s*[""']?(?<mcharset1>[^""'>\s;]+)|<meta[^>]+content\s*=\s*[""'][^""']*charset\s*=\s*(?<mcharset2>[^""'>\s;]+)",
             RegexOptions.IgnoreCase Or RegexOptions.Singleline,
             TimeSpan.FromSeconds(2)
         )
-        Dim metaMatch As Match = metaCharsetRegex.Match(wkOrginalStr)
-        wkCharset = metaMatch.Groups("mcharaset1").Value
+        Dim metaMatch As Match = metaCharsetRegex.Match(wkOriginalStr)
+        wkCharset = metaMatch.Groups("mcharset1").Value
         If String.IsNullOrEmpty(wkCharset) Then
-            wkCharset = metaMatch.Groups("mcharaset2").Value
+            wkCharset = metaMatch.Groups("mcharset2").Value
         End If
         If wkCharset Is Nothing Then
             wkCharset = ""
@@ -61,25 +61,25 @@ Module Module1
             Dim wkEucText As String = IO.File.ReadAllText(inFileName, wkEuc)
             Dim eucBytes As Byte() = wkEuc.GetBytes(wkEucText)
             Dim sjisBytes As Byte() = System.Text.Encoding.Convert(wkEuc, wkShiftJis, eucBytes)
-            wkOrginalUtf8 = wkShiftJis.GetString(sjisBytes)
+            wkHtml = wkShiftJis.GetString(sjisBytes)
         ElseIf wkCharset = "UTF-8" OrElse wkCharset = "UTF8" Then
             Dim wkUtfText As String = IO.File.ReadAllText(inFileName, wkUtf)
             Dim utf8Bytes As Byte() = wkUtf.GetBytes(wkUtfText)
             Dim sjisBytes As Byte() = System.Text.Encoding.Convert(wkUtf, wkShiftJis, utf8Bytes)
-            wkOrginalUtf8 = wkShiftJis.GetString(sjisBytes)
+            wkHtml = wkShiftJis.GetString(sjisBytes)
         Else
             ' A missing or unrecognised charset keeps the Shift_JIS reading from above.
-            wkOrginalUtf8 = wkOrginalStr
+            wkHtml = wkOriginalStr
         End If
         ' U+00A0 is turned into a plain space before matching. Any U+00A0 that HtmlDecode produces
         ' later is still handled by trailingSpaces.
-        wkOrginalUtf8 = wkOrginalUtf8.Replace(ChrW(&HA0), " "c)
+        wkHtml = wkHtml.Replace(ChrW(&HA0), " "c)
 
         ' Script and style blocks are removed before any matching, so their contents cannot be
         ' taken for posts or tags. The \1 back-reference requires the closing tag to match the
         ' opening one.
-        wkOrginalUtf8 = Regex.Replace(
-            wkOrginalUtf8,
+        wkHtml = Regex.Replace(
+            wkHtml,
             "(?is)<(script|style)\b[\s\S]*?</\1>",
             "",
             RegexOptions.IgnoreCase Or RegexOptions.Singleline
@@ -91,7 +91,7 @@ Module Module1
             RegexOptions.IgnoreCase Or RegexOptions.Singleline,
             TimeSpan.FromSeconds(2)
         )
-        Dim titleMatch As Match = titleRegex.Match(wkOrginalUtf8)
+        Dim titleMatch As Match = titleRegex.Match(wkHtml)
         If titleMatch.Success Then
             wkTitle = HtmlDecode(titleMatch.Groups("mtitle").Value)
         Else
@@ -148,7 +148,7 @@ Module Module1
 
         ' Whole lines inside a body that look like a post header (number, "：", a dated timestamp)
         ' are deleted.
-        Dim sitarabaDateIdRegex As New Regex(
+        Dim shitarabaDateIdRegex As New Regex(
             "(?m)^\s*\d+\s*：.*?\d{4}/\d{2}/\d{2}\([^)]*\)\s+\d{2}:\d{2}:\d{2}.*$",
             RegexOptions.Multiline
         )
@@ -158,10 +158,10 @@ Module Module1
         ' The Shitaraba layout is only considered for pages declaring EUC-JP. UTF-8 and Shift_JIS
         ' pages never take this branch, even if they carry the markers tested here.
         If wkCharset = "EUC-JP" OrElse wkCharset = "EUC_JP" Then
-            isShitaraba = wkOrginalUtf8.IndexOf("id=""comment_", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
-                          wkOrginalUtf8.IndexOf("したらば掲示板", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
-                          wkOrginalUtf8.IndexOf("jbbs.shitaraba.net", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
-                          Regex.IsMatch(wkOrginalUtf8, "(?is)<dt>\s*<a\s+name=""\d+""", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            isShitaraba = wkHtml.IndexOf("id=""comment_", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
+                          wkHtml.IndexOf("したらば掲示板", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
+                          wkHtml.IndexOf("jbbs.shitaraba.net", StringComparison.OrdinalIgnoreCase) >= 0 OrElse
+                          Regex.IsMatch(wkHtml, "(?is)<dt>\s*<a\s+name=""\d+""", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         Else
             isShitaraba = False
         End If
@@ -170,12 +170,12 @@ Module Module1
             boardType = "Shitaraba"
             ' Nested rep-comment blocks contain their own dt/dd pairs. They are removed first so
             ' those pairs are not read as top-level posts.
-            wkOrginalUtf8 = Regex.Replace(wkOrginalUtf8,
+            wkHtml = Regex.Replace(wkHtml,
                  "(?is)<dl\s+class=""rep-comment""[^>]*>.*?</dl>",
                  "",
                  RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             ' 見出し/本文の両方から数値IDのコメントを抽出
-            wkOrginalUtf8 = Regex.Replace(wkOrginalUtf8, "(?s)<!--.*?-->", "")
+            wkHtml = Regex.Replace(wkHtml, "(?s)<!--.*?-->", "")
             ' 旧形式はコメントアウトされているので、マッチを避ける。
             Dim shitarabaEntryRegexOld As String =
                 "(?s)<dt\s+id=""comment_(?<mnumber>\d+)""[^>]*>.*?<b>(?<mname>[^<]*?)</b>.*?：\s*(?<mdate>[^<\r\n]+).*?</dt>\s*<dd[^>]*>\s*(?<minfo>.*?)\s*</dd>"
@@ -189,7 +189,7 @@ Module Module1
             ' the id="comment_" pattern is used. A match that runs longer than 12 seconds throws
             ' RegexMatchTimeoutException, which is not caught inside this function.
             Dim shitarabaEntryRegex As New Regex(
-                If(Regex.IsMatch(wkOrginalUtf8, "(?is)<dt>\s*<a\s+name=""\d+""", RegexOptions.IgnoreCase Or RegexOptions.Singleline),
+                If(Regex.IsMatch(wkHtml, "(?is)<dt>\s*<a\s+name=""\d+""", RegexOptions.IgnoreCase Or RegexOptions.Singleline),
                    shitarabaEntryRegexNew,
                    shitarabaEntryRegexOld),
                 RegexOptions.IgnoreCase Or RegexOptions.Multiline Or RegexOptions.Singleline,
@@ -198,24 +198,24 @@ Module Module1
             ' Keys are post numbers, so output is always in ascending numeric order. If a number
             ' appears twice, the later match replaces the earlier one.
             Dim shitaraba As New SortedDictionary(Of Integer, Tuple(Of String, String, String))()
-            For Each sitMatch As Match In shitarabaEntryRegex.Matches(wkOrginalUtf8)
-                Dim numStr As String = sitMatch.Groups("mnumber").Value.Trim()
-                Dim name As Integer
+            For Each shitarabaMatch As Match In shitarabaEntryRegex.Matches(wkHtml)
+                Dim numStr As String = shitarabaMatch.Groups("mnumber").Value.Trim()
+                Dim number As Integer
                 ' Numbers that do not fit in an Integer are skipped, and so are empty numbers.
-                If Integer.TryParse(numStr, name) Then
-                    Dim nameText As String = sitMatch.Groups("mname").Value
+                If Integer.TryParse(numStr, number) Then
+                    Dim nameText As String = shitarabaMatch.Groups("mname").Value
                     nameText = aTagRegex.Replace(nameText, "${t}")
                     nameText = tagRegex.Replace(nameText, "")
                     nameText = HtmlDecode(nameText).Trim()
                     nameText = Regex.Replace(nameText, "[:：]\s*$", "")
 
-                    Dim dateText As String = sitMatch.Groups("mdate").Value
+                    Dim dateText As String = shitarabaMatch.Groups("mdate").Value
                     dateText = tagRegex.Replace(dateText, "")
                     dateText = HtmlDecode(dateText).Trim()
 
-                    Dim infoSource As String = sitMatch.Groups("b").Value
+                    Dim infoSource As String = shitarabaMatch.Groups("b").Value
                     If String.IsNullOrEmpty(infoSource) Then
-                        infoSource = sitMatch.Groups("minfo").Value
+                        infoSource = shitarabaMatch.Groups("minfo").Value
                     End If
                     ' Source newlines are dropped before <br> is turned into CRLF. Only <br> tags
                     ' decide line breaks in the body.
@@ -232,12 +232,12 @@ Module Module1
                     info = Regex.Replace(info, "\r\n|\r|\n", vbCrLf)
 
                     info = hideAnchorRegex.Replace(info, "$1")
-                    info = sitarabaDateIdRegex.Replace(info, "")
+                    info = shitarabaDateIdRegex.Replace(info, "")
                     info = info.Replace("javascript:void(0);", "")
                     info = multiNewLine.Replace(info, vbCrLf & vbCrLf)
                     info = trailingSpaces.Replace(info, "")
                     info = info.Trim()
-                    shitaraba(name) = Tuple.Create(nameText, dateText, info)
+                    shitaraba(number) = Tuple.Create(nameText, dateText, info)
                 End If
             Next
             For Each rec In shitaraba
@@ -302,8 +302,8 @@ Module Module1
         Else
             ' The archive layout requires both the archive path in the page and a contributor div
             ' that opens with a numbered anchor.
-            If wkOrginalUtf8.IndexOf("mimizun.com/log/2ch/", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso
-               Regex.IsMatch(wkOrginalUtf8, "(?is)<div\b[^>]*\bclass\s*=\s*[""']contributor[""'][^>]*>\s*<a\s+name\s*=\s*[""']\d+[""']", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Singleline) Then
+            If wkHtml.IndexOf("mimizun.com/log/2ch/", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso
+               Regex.IsMatch(wkHtml, "(?is)<div\b[^>]*\bclass\s*=\s*[""']contributor[""'][^>]*>\s*<a\s+name\s*=\s*[""']\d+[""']", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Singleline) Then
                 boardType = "MIMIZUN"
                 ' Each post is a contributor div holding number, name and date, followed by a res
                 ' div holding the body. The body must be followed by the next contributor div or
@@ -314,7 +314,7 @@ Module Module1
                     TimeSpan.FromSeconds(12)
                 )
                 Dim mimizun As New SortedDictionary(Of Integer, Tuple(Of String, String, String))()
-                For Each mimMatch As Match In mimizunRegex.Matches(wkOrginalUtf8)
+                For Each mimMatch As Match In mimizunRegex.Matches(wkHtml)
                     Dim numStr As String = mimMatch.Groups("mnumber").Value.Trim()
                     Dim number As Integer
                     If Integer.TryParse(numStr, number) Then
@@ -403,27 +403,27 @@ Module Module1
                     TimeSpan.FromSeconds(10)
                 )
                 ' A dl with class "thread" takes priority over every count below.
-                Dim isDlThread As Boolean = Regex.IsMatch(wkOrginalUtf8, "(?is)<dl\b[^>]*\bclass\s*=\s*[""'][^""']*\bthread\b[^""']*[""']", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-                Dim hasNewItemHeader As Boolean = Regex.IsMatch(wkOrginalUtf8, "(?is)<dt>\s*<a\s+name=""\d+""", RegexOptions.IgnoreCase Or RegexOptions.Singleline) OrElse
-                                                  Regex.IsMatch(wkOrginalUtf8, "(?is)<dt><a\s+name=", RegexOptions.IgnoreCase Or RegexOptions.Singleline) OrElse
-                                                  Regex.IsMatch(wkOrginalUtf8, "(?is)<dt>\s*\d+\s*：", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim isDlThread As Boolean = Regex.IsMatch(wkHtml, "(?is)<dl\b[^>]*\bclass\s*=\s*[""'][^""']*\bthread\b[^""']*[""']", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                Dim hasDtHeader As Boolean = Regex.IsMatch(wkHtml, "(?is)<dt>\s*<a\s+name=""\d+""", RegexOptions.IgnoreCase Or RegexOptions.Singleline) OrElse
+                                                  Regex.IsMatch(wkHtml, "(?is)<dt><a\s+name=", RegexOptions.IgnoreCase Or RegexOptions.Singleline) OrElse
+                                                  Regex.IsMatch(wkHtml, "(?is)<dt>\s*\d+\s*：", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
                 Dim newCount As Integer = 0
                 Dim itestCount As Integer = 0
                 If isDlThread Then
                     boardType = "DL"
                 Else
-                    newCount = postStartRegex.Matches(wkOrginalUtf8).Count
-                    itestCount = postDivRegex.Matches(wkOrginalUtf8).Count
+                    newCount = postStartRegex.Matches(wkHtml).Count
+                    itestCount = postDivRegex.Matches(wkHtml).Count
                     ' Decision order: NEW needs at least as many post starts as post divs, at
                     ' least one of them, and no dt-style headers. ITEST takes equal or larger
                     ' nonzero div counts even when dt headers exist. OLD is chosen only when the
                     ' counts are zero but dt headers exist. For example, newCount = 3 and
                     ' itestCount = 3 with a dt header gives ITEST.
-                    If newCount >= itestCount AndAlso newCount > 0 AndAlso Not hasNewItemHeader Then
+                    If newCount >= itestCount AndAlso newCount > 0 AndAlso Not hasDtHeader Then
                         boardType = "NEW"
                     ElseIf itestCount >= newCount AndAlso itestCount > 0 Then
                         boardType = "ITEST"
-                    ElseIf hasNewItemHeader Then
+                    ElseIf hasDtHeader Then
                         boardType = "OLD"
                     Else
                         ' With no recognised layout, the function returns at once with a "0件" line
@@ -436,7 +436,7 @@ Module Module1
 
                 ' Keys are post numbers, and the values are name, date, ID and body. The ID field
                 ' is the extra item compared with the other layouts.
-                Dim itest As New SortedDictionary(Of Integer, Tuple(Of String, String, String, String))
+                Dim posts As New SortedDictionary(Of Integer, Tuple(Of String, String, String, String))
                 If boardType = "DL" Then
                     ' dl.thread 形式: dt に名前#IDなど、dd に本文が入る。
                     ' 例: <dt>1 名前:... 投稿日:... ID:xxxx </dt><dd>... <br> ...</dd>
@@ -451,7 +451,7 @@ Module Module1
                     ' An ID stops at the first character that is not a letter, digit, "+", "/" or
                     ' ".".
                     Dim dlHeadId As New Regex("\bID[:：]\s*(?<i>[A-Za-z0-9+/\.]+)", RegexOptions.Singleline)
-                    For Each pairMatch As Match In dlPairRegex.Matches(wkOrginalUtf8)
+                    For Each pairMatch As Match In dlPairRegex.Matches(wkHtml)
                         ' DT と DD を取得
                         Dim dtRaw As String = pairMatch.Groups("h").Value
                         Dim bodyRaw As String = pairMatch.Groups("b").Value
@@ -499,7 +499,7 @@ Module Module1
                             body = multiNewLine.Replace(body, vbCrLf & vbCrLf)
                             body = trailingSpaces.Replace(body, "")
                             body = body.Trim()
-                            itest(numValue) = Tuple.Create(nameStr, dStr, idStr, body)
+                            posts(numValue) = Tuple.Create(nameStr, dStr, idStr, body)
                         End If
                     Next
 
@@ -538,7 +538,7 @@ Module Module1
                         RegexOptions.IgnoreCase Or RegexOptions.Singleline,
                         TimeSpan.FromSeconds(15)
                     )
-                    For Each postMatch As Match In newPostRegex.Matches(wkOrginalUtf8)
+                    For Each postMatch As Match In newPostRegex.Matches(wkHtml)
                         Dim postHtml As String = postMatch.Value
                         Dim postNumberMatch As Match = newPostIdRegex.Match(postHtml)
                         Dim numberText As String = postNumberMatch.Groups("n").Value.Trim()
@@ -614,13 +614,13 @@ Module Module1
                             ' (case-insensitive) is found.
                             If postBody = "" Then
                                 Dim idMarker As String = "<div id=""" & postNumber.ToString() & """"
-                                Dim idPos As Integer = wkOrginalUtf8.IndexOf(idMarker, StringComparison.OrdinalIgnoreCase)
+                                Dim idPos As Integer = wkHtml.IndexOf(idMarker, StringComparison.OrdinalIgnoreCase)
                                 If idPos >= 0 Then
                                     Dim neighborEnd As Integer = -1
                                     ' The search starts one character past the marker so that the
                                     ' post's own div is not found as the next post.
                                     Dim neighborMatch As Match = System.Text.RegularExpressions.Regex.Match(
-                                        wkOrginalUtf8.Substring(idPos + 1),
+                                        wkHtml.Substring(idPos + 1),
                                         "(?is)<div\s+id=""\d+""[^>]*\bclass=""clear\s+post""",
                                         System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Singleline)
                                     If neighborMatch.Success Then
@@ -631,9 +631,9 @@ Module Module1
                                     ' neighborEnd is past idPos only when a following post div was
                                     ' found. Otherwise the section runs to the end of the page.
                                     If neighborEnd > idPos Then
-                                        postSection = wkOrginalUtf8.Substring(idPos, neighborEnd - idPos)
+                                        postSection = wkHtml.Substring(idPos, neighborEnd - idPos)
                                     Else
-                                        postSection = wkOrginalUtf8.Substring(idPos)
+                                        postSection = wkHtml.Substring(idPos)
                                     End If
 
                                     Dim fallbackMatch As Match = newPostBodyRegex.Match(postSection)
@@ -659,19 +659,19 @@ Module Module1
                             End If
 
                             ' A post is stored even if all three body sources came up empty.
-                            itest(postNumber) = Tuple.Create(nameText, dateText, userId, postBody)
+                            posts(postNumber) = Tuple.Create(nameText, dateText, userId, postBody)
                         End If
                     Next
 
                     ' This second pattern only runs when the NEW pattern produced no posts at all
                     ' and the page mentions threadview_response.
-                    If itest.Count = 0 AndAlso Regex.IsMatch(wkOrginalUtf8, "(?is)\bthreadview_response\b", RegexOptions.IgnoreCase Or RegexOptions.Singleline) Then
+                    If posts.Count = 0 AndAlso Regex.IsMatch(wkHtml, "(?is)\bthreadview_response\b", RegexOptions.IgnoreCase Or RegexOptions.Singleline) Then
                         Dim newCommentRegex As New Regex(
                             "(?is)<li\b[^>]*\bid=""res_(?<mnumber>\d+)""[^>]*\bclass=""[^""]*\bthreadview_response\b[^""]*""[^>]*>[\s\S]*?(?:<div\b[^>]*\bclass=""threadview_response_info""[^>]*>(?<mhead>[\s\S]*?)</div>)?[\s\S]*?<div\b[^>]*\bclass=""threadview_response_body""[^>]*>(?<minfo>[\s\S]*?)</div>(?:(?:(?!</li>)[\s\S])*?ID:(?<mid>[^<\s]+))?[\s\S]*?</li>",
                             RegexOptions.IgnoreCase Or RegexOptions.Singleline,
                             TimeSpan.FromSeconds(15)
                         )
-                        For Each postMatch As Match In newCommentRegex.Matches(wkOrginalUtf8)
+                        For Each postMatch As Match In newCommentRegex.Matches(wkHtml)
                             Dim postHtml As String = postMatch.Value
                             Dim numberText As String = postMatch.Groups("mnumber").Value.Trim()
                             Dim postNumber As Integer
@@ -751,11 +751,11 @@ Module Module1
 
                                 If info = "" Then
                                     Dim idMarker As String = "<div id=""" & postNumber.ToString() & """"
-                                    Dim idPos As Integer = wkOrginalUtf8.IndexOf(idMarker, StringComparison.OrdinalIgnoreCase)
+                                    Dim idPos As Integer = wkHtml.IndexOf(idMarker, StringComparison.OrdinalIgnoreCase)
                                     If idPos >= 0 Then
                                         Dim neighborEnd As Integer = -1
                                         Dim neighborMatch As Match = System.Text.RegularExpressions.Regex.Match(
-                                            wkOrginalUtf8.Substring(idPos + 1),
+                                            wkHtml.Substring(idPos + 1),
                                             "(?is)<div\s+id=""\d+""[^>]*\bclass=""clear\s+post""",
                                             System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Singleline)
                                         If neighborMatch.Success Then
@@ -764,9 +764,9 @@ Module Module1
 
                                         Dim postSection As String
                                         If neighborEnd > idPos Then
-                                            postSection = wkOrginalUtf8.Substring(idPos, neighborEnd - idPos)
+                                            postSection = wkHtml.Substring(idPos, neighborEnd - idPos)
                                         Else
-                                            postSection = wkOrginalUtf8.Substring(idPos)
+                                            postSection = wkHtml.Substring(idPos)
                                         End If
 
                                         Dim fallbackMatch As Match = newPostBodyRegex.Match(postSection)
@@ -790,7 +790,7 @@ Module Module1
                                         End If
                                     End If
                                 End If
-                                itest(postNumber) = Tuple.Create(nameText, dateText, userId, info)
+                                posts(postNumber) = Tuple.Create(nameText, dateText, userId, info)
                             End If
                         Next
                     End If
@@ -801,14 +801,14 @@ Module Module1
                         RegexOptions.IgnoreCase Or RegexOptions.Singleline,
                         TimeSpan.FromSeconds(15)
                     )
-                    Dim itestCommentMatches As MatchCollection = itestCommentRegex.Matches(wkOrginalUtf8)
-                    For Each reMatch As Match In itestCommentMatches
-                        Dim numberText As String = reMatch.Groups("mnumber").Value.Trim()
+                    Dim itestCommentMatches As MatchCollection = itestCommentRegex.Matches(wkHtml)
+                    For Each itestMatch As Match In itestCommentMatches
+                        Dim numberText As String = itestMatch.Groups("mnumber").Value.Trim()
                         Dim intNumber As Integer
                         If Integer.TryParse(numberText, intNumber) Then
-                            Dim headContent As String = reMatch.Groups("mhead").Value
+                            Dim headContent As String = itestMatch.Groups("mhead").Value
                             If String.IsNullOrEmpty(headContent) Then
-                                headContent = reMatch.Value
+                                headContent = itestMatch.Value
                             End If
                             Dim headText As String = headContent
                             headText = brRegex.Replace(headText, vbCrLf)
@@ -851,10 +851,10 @@ Module Module1
                                     dateText = HtmlDecode(dateInputMatch.Groups("d").Value).Trim()
                                 End If
                             End If
-                            Dim userId As String = reMatch.Groups("mid").Value.Trim()
-                            Dim info As String = reMatch.Groups("b").Value
+                            Dim userId As String = itestMatch.Groups("mid").Value.Trim()
+                            Dim info As String = itestMatch.Groups("b").Value
                             If String.IsNullOrEmpty(info) Then
-                                info = reMatch.Groups("minfo").Value
+                                info = itestMatch.Groups("minfo").Value
                             End If
                             info = hideAnchorRegex.Replace(info, "$1")
                             info = brRegex.Replace(info, vbCrLf)
@@ -867,7 +867,7 @@ Module Module1
                             info = trailingSpaces.Replace(info, "")
                             info = multiNewLine.Replace(info, vbCrLf & vbCrLf)
                             info = info.Trim()
-                            itest(intNumber) = Tuple.Create(nameText, dateText, userId, info)
+                            posts(intNumber) = Tuple.Create(nameText, dateText, userId, info)
                         End If
                     Next
 
@@ -880,7 +880,7 @@ Module Module1
                         RegexOptions.IgnoreCase Or RegexOptions.Singleline,
                         TimeSpan.FromSeconds(15)
                     )
-                    For Each oldMatch As Match In oldPostRegex.Matches(wkOrginalUtf8)
+                    For Each oldMatch As Match In oldPostRegex.Matches(wkHtml)
                         Dim numberText As String = oldMatch.Groups("mnumber").Value.Trim()
                         Dim intNumber As Integer
                         If Integer.TryParse(numberText, intNumber) Then
@@ -902,19 +902,19 @@ Module Module1
                             info = multiNewLine.Replace(info, vbCrLf & vbCrLf)
                             info = info.Trim()
 
-                            itest(intNumber) = Tuple.Create(nameText, dateText, userId, info)
+                            posts(intNumber) = Tuple.Create(nameText, dateText, userId, info)
                         End If
                     Next
 
                 End If
 
                 ' No posts still produces a summary line with "0件" and the board type.
-                If itest.Count = 0 Then
+                If posts.Count = 0 Then
                     wkHead.Append(vbCrLf).Append("0件 取得年月日(").Append(DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss")).Append(")").Append(" " & boardType)
                     outHead = wkHead.ToString()
                 Else
                     pageMaxNumber = 0
-                    For Each rec In itest
+                    For Each rec In posts
                         If rec.Key > pageMaxNumber Then
                             pageMaxNumber = rec.Key
                         End If
@@ -925,37 +925,37 @@ Module Module1
                         End If
                         wkHead.Append(vbCrLf).Append(rec.Value.Item4).Append(vbCrLf).Append(wkLine)
                     Next
-                    Dim itestMissing As New List(Of Integer)()
+                    Dim postsMissing As New List(Of Integer)()
                     If pageMaxNumber > 0 Then
                         For n As Integer = 1 To pageMaxNumber
-                            If Not itest.ContainsKey(n) Then
-                                itestMissing.Add(n)
+                            If Not posts.ContainsKey(n) Then
+                                postsMissing.Add(n)
                             End If
                         Next
                     End If
-                    wkHead.Append(vbCrLf).Append("最大レス番: ").Append(pageMaxNumber.ToString()).Append("、取得件数: ").Append(itest.Count.ToString())
-                    If itestMissing.Count > 0 Then
+                    wkHead.Append(vbCrLf).Append("最大レス番: ").Append(pageMaxNumber.ToString()).Append("、取得件数: ").Append(posts.Count.ToString())
+                    If postsMissing.Count > 0 Then
                         Dim maxMissing As Integer = 200
-                        Dim limit As Integer = If(itestMissing.Count < maxMissing, itestMissing.Count, maxMissing)
+                        Dim limit As Integer = If(postsMissing.Count < maxMissing, postsMissing.Count, maxMissing)
                         Dim missTexts As New List(Of String)()
                         For i As Integer = 0 To limit - 1
-                            missTexts.Add(itestMissing(i).ToString())
+                            missTexts.Add(postsMissing(i).ToString())
                         Next
                         wkHead.Append("、欠番推定: ")
-                        Dim itestColumn As Integer = 0
+                        Dim postsColumn As Integer = 0
                         For Each token As String In missTexts
-                            If itestColumn > 0 Then
+                            If postsColumn > 0 Then
                                 wkHead.Append("、")
-                                If itestColumn Mod 25 = 0 Then
+                                If postsColumn Mod 25 = 0 Then
                                     wkHead.Append(vbCrLf)
                                 End If
                             End If
                             wkHead.Append(token)
-                            itestColumn += 1
+                            postsColumn += 1
                         Next
                         wkHead.Append(vbCrLf)
-                        If itestMissing.Count > maxMissing Then
-                            wkHead.Append("…(他").Append((itestMissing.Count - maxMissing).ToString()).Append("件)")
+                        If postsMissing.Count > maxMissing Then
+                            wkHead.Append("…(他").Append((postsMissing.Count - maxMissing).ToString()).Append("件)")
                         End If
                     End If
                     wkHead.Append(" 取得年月日(").Append(DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss")).Append(")").Append(" " & boardType)
