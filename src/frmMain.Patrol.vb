@@ -23,7 +23,7 @@ Partial Public Class frmMain
         Dim itemCount As Long = 0
         Dim fileName As String = ""
         Dim destPath As String = ""
-        Dim wTitle As String = ""
+        Dim saveFileName As String = ""
 
         If LockFlg = 1 Then
             MessageBox.Show(ExpirationOfaTerm, "Warnning")
@@ -133,20 +133,20 @@ Partial Public Class frmMain
                     Continue For
                 End If
 
-                Dim tgrFile As String = itemCount.ToString("D4") & ".txt"
-                Dim wrkFilePath As String = Path.Combine(wrkPath, tgrFile)
+                Dim workFileName As String = itemCount.ToString("D4") & ".txt"
+                Dim wrkFilePath As String = Path.Combine(wrkPath, workFileName)
 
                 ' 5) .txt の件数解析（fsr to r など）
 
                 Dim afterNumber As Long = 0
                 Dim prevNumber As Long = bbsInfo.numberOfPosts
-                Dim FileTitle As String = ""
+                Dim extractReason As String = ""
 
                 ' A missing .txt only fails this entry. The loop goes on with the rest.
                 If Not File.Exists(wrkFilePath) Then
                     ' txt が無ければスキップ（html_readで作られている前提）
                     bbsInfo.numberOfPostsAdd = 0
-                    bbsInfo.status = $"Error!! txtが見つかりません({tgrFile}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
+                    bbsInfo.status = $"Error!! txtが見つかりません({workFileName}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
                     Continue For
                 End If
 
@@ -158,13 +158,13 @@ Partial Public Class frmMain
                 Dim extractedTitleFromHtml As String = ""
 
                 '先頭タイトル取得
-                Dim lines0 As String() =
+                Dim bodyLines As String() =
     bodyText.Replace(vbCrLf, vbLf).
              Replace(vbCr, vbLf).
              Split({vbLf}, StringSplitOptions.None)
                 Dim addNum As Long
-                For Each ln0 In lines0
-                    Dim t = If(ln0, "").Trim()
+                For Each bodyLine In bodyLines
+                    Dim t = If(bodyLine, "").Trim()
                     If t.Length > 0 Then
                         extractedTitleFromHtml = t
                         Exit For
@@ -174,16 +174,16 @@ Partial Public Class frmMain
                 ' 「全 ....レス、....KB) *このスレは....」 を抽出
                 ' 抽出対象（例）: "11 ( + 3 ?)" の "11" をレス数として使う
 
-                If Not TryExtractRecCnt(lines0, afterNumber, FileTitle) Then
+                If Not TryExtractRecCnt(bodyLines, afterNumber, extractReason) Then
                     bbsInfo.numberOfPostsAdd = 0
                     bbsInfo.status =
-                        $"Error!! 取得件数を抽出できません({FileTitle}/enc={enc}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
+                        $"Error!! 取得件数を抽出できません({extractReason}/enc={enc}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
                     Continue For
                 End If
                 ' 最終スレ数が 0 以下はスキップ
                 If afterNumber <= 0 Then
                     bbsInfo.numberOfPostsAdd = 0
-                    bbsInfo.status = $"Error!! 取得件数が0以下({FileTitle}/enc={enc}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
+                    bbsInfo.status = $"Error!! 取得件数が0以下({extractReason}/enc={enc}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
                     Continue For
                 End If
 
@@ -194,7 +194,7 @@ Partial Public Class frmMain
                 ElseIf addNum < 0 Then
                     addNum = 0
                     bbsInfo.status =
-                        $"Warn!! 取得件数が減少({prevNumber}->{afterNumber}/{FileTitle}/enc={enc}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
+                        $"Warn!! 取得件数が減少({prevNumber}->{afterNumber}/{extractReason}/enc={enc}) {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
                 End If
 
                 bbsInfo.numberOfPostsAdd = addNum
@@ -208,21 +208,21 @@ Partial Public Class frmMain
                 ' 5-9) 移動先ファイル名（bbsName）を決める（相談スレ対応含む）
                 If Not String.IsNullOrEmpty(bbsInfo.fileName) Then
                     ' 既存の fileName がある場合は、そのファイル名で保存
-                    wTitle = bbsInfo.fileName & ".txt"
+                    saveFileName = bbsInfo.fileName & ".txt"
                 ElseIf Not String.IsNullOrEmpty(extractedTitleFromHtml) Then
                     ' fileName が空ならタイトルから取得
-                    wTitle = extractedTitleFromHtml & ".txt"
+                    saveFileName = extractedTitleFromHtml & ".txt"
                 ElseIf Not String.IsNullOrEmpty(bbsInfo.bbsName) Then
                     ' bbsNameで保存
-                    wTitle = bbsInfo.bbsName & ".txt"
+                    saveFileName = bbsInfo.bbsName & ".txt"
                 Else
                     ' 最後の保険
-                    wTitle = tgrFile
+                    saveFileName = workFileName
                 End If
 
                 ' 5-10) 移動（プレビューで決めた save_to に）
                 Try
-                    MoveFileToSavePath(wrkFilePath, SaveTo, wTitle)
+                    MoveFileToSavePath(wrkFilePath, SaveTo, saveFileName)
                 Catch exMove As Exception
                     ' The post count was already updated above, so a failed move keeps the new
                     ' count and only resets the added count.
@@ -250,7 +250,7 @@ Partial Public Class frmMain
                     Dim htmlSourcePath As String = Path.Combine(wrkPath, itemCount.ToString("D4") & ".html")
 
                     ' ベース名は保存ファイル名（.txtを除いた部分）を使う
-                    Dim htmlBaseName As String = Path.GetFileNameWithoutExtension(wTitle)
+                    Dim htmlBaseName As String = Path.GetFileNameWithoutExtension(saveFileName)
 
                     ' 追加のサニタイズが必要ならここで（環境により不要）
                     htmlBaseName = GetSafeFileName(htmlBaseName)

@@ -162,7 +162,7 @@ Partial Public Class frmMain
         rtxtWResult.ScrollToCaret()
     End Sub
 
-    Private Sub btnTop_Click_1(sender As Object, e As EventArgs) Handles btnTop.Click
+    Private Sub btnTop_Click(sender As Object, e As EventArgs) Handles btnTop.Click
         rtxtWResult.SelectionStart = 0
         rtxtWResult.ScrollToCaret()
     End Sub
@@ -535,9 +535,9 @@ Partial Public Class frmMain
             End If
         End If
         ' 末尾4000文字内の「N件」で代用する
-        Dim zeroMatch As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(If(textAll.Length > 4000, textAll.Substring(textAll.Length - 4000), textAll), "(\d+)\s*件", System.Text.RegularExpressions.RegexOptions.Singleline)
-        If zeroMatch.Success Then
-            If Integer.TryParse(zeroMatch.Groups(1).Value, recCnt) AndAlso recCnt > 0 Then
+        Dim tailCountMatch As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(If(textAll.Length > 4000, textAll.Substring(textAll.Length - 4000), textAll), "(\d+)\s*件", System.Text.RegularExpressions.RegexOptions.Singleline)
+        If tailCountMatch.Success Then
+            If Integer.TryParse(tailCountMatch.Groups(1).Value, recCnt) AndAlso recCnt > 0 Then
                 '一応TrueはTrueとしておく
                 reason = "取得件数が無く末尾のN件で代用"
                 Return True
@@ -674,8 +674,8 @@ Partial Public Class frmMain
         End If
 
         ' 末尾の最後の非空行が「0件 取得年月日」ヘッダーなら、本文抽出0件として失敗扱いにする
-        For idx2 As Integer = allLines.Length - 1 To 0 Step -1
-            Dim ln As String = If(allLines(idx2), "").Trim()
+        For lineIndex As Integer = allLines.Length - 1 To 0 Step -1
+            Dim ln As String = If(allLines(lineIndex), "").Trim()
             If ln = "" Then Continue For
             If System.Text.RegularExpressions.Regex.IsMatch(ln, "^\s*0\s*件\s+取得年月日", System.Text.RegularExpressions.RegexOptions.None) Then
                 reason = "本文抽出0件（巡回HTMLがスレ本文ではない/変換失敗の可能性）"
