@@ -107,7 +107,7 @@ Module Module1
         ' タイトル部
         wkHead.Append(wkTitle).Append(vbCrLf).Append(wkLine)
 
-        ' 4) コメント解析正規表現
+        ' コメント解析正規表現
         Dim brRegex As New Regex(
             "(?is)<br\s*/?>",
             RegexOptions.IgnoreCase Or RegexOptions.Singleline

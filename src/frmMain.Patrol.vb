@@ -99,7 +99,6 @@ Partial Public Class frmMain
                 Await Task.Delay(50)
             Next
 
-            'おまけ
             Dim fileList As String() = Directory.GetFiles(wrkPath, "*.html")
             If fileList IsNot Nothing AndAlso fileList.Length > 0 Then
                 Await htmlRead(fileList, wrkPath, 0)
@@ -136,7 +135,7 @@ Partial Public Class frmMain
                 Dim workFileName As String = itemCount.ToString("D4") & ".txt"
                 Dim wrkFilePath As String = Path.Combine(wrkPath, workFileName)
 
-                ' 5) .txt の件数解析（fsr to r など）
+                ' .txt の件数解析
 
                 Dim afterNumber As Long = 0
                 Dim prevNumber As Long = bbsInfo.numberOfPosts
@@ -205,7 +204,7 @@ Partial Public Class frmMain
                     bbsInfo.status = $"Success {DateTime.Now:yyyy/MM/dd HH:mm:ss}"
                 End If
 
-                ' 5-9) 移動先ファイル名（bbsName）を決める（相談スレ対応含む）
+                ' 移動先ファイル名（bbsName）を決める（相談スレ対応含む）
                 If Not String.IsNullOrEmpty(bbsInfo.fileName) Then
                     ' 既存の fileName がある場合は、そのファイル名で保存
                     saveFileName = bbsInfo.fileName & ".txt"
@@ -220,7 +219,7 @@ Partial Public Class frmMain
                     saveFileName = workFileName
                 End If
 
-                ' 5-10) 移動（プレビューで決めた save_to に）
+                ' 保存先へ移動
                 Try
                     MoveFileToSavePath(wrkFilePath, SaveTo, saveFileName)
                 Catch exMove As Exception
@@ -245,7 +244,7 @@ Partial Public Class frmMain
                     bbsInfo.bbsName = extractedTitleFromHtml
                 End If
 
-                ' ★同じ番号の .html をコピーして html に保存（保存先にすでにあれば上書き）
+                ' 同じ番号の .html をコピーして html に保存（保存先にすでにあれば上書き）
                 Try
                     Dim htmlSourcePath As String = Path.Combine(wrkPath, itemCount.ToString("D4") & ".html")
 

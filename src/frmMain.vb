@@ -66,17 +66,17 @@ Partial Public Class frmMain
     ''' <summary>
     ''' _isPatrolWorking is written only on the UI thread, so reads there need no locking.
     ''' </summary>
-    Private _isPatrolWorking As Boolean = False   ' ★UIスレッドだけが書く
+    Private _isPatrolWorking As Boolean = False   ' UIスレッドだけが書く
 
     Private gRegistKey As String
     Private dtCreate As Date
 
     Public LockFlg As Integer = 0
     Dim SetupScreenMsg As String      'セットアップ画面起動メッセージ
-    Dim ExitMsg As String           '4.2.10 アプリ終了メッセージ
-    Dim RegistrationMsg As String        '4.3.1.1 書庫名称登録メッセージ
-    Dim DeletionMsg As String        '4.3.3.1 書庫名称削除メッセージ
-    Dim DesktopSwitchoverMsg As String  '4.6.5 デスクトップ切替
+    Dim ExitMsg As String           'アプリ終了メッセージ
+    Dim RegistrationMsg As String        '書庫名称登録メッセージ
+    Dim DeletionMsg As String        '書庫名称削除メッセージ
+    Dim DesktopSwitchoverMsg As String  'デスクトップ切替
     Dim ExpirationOfaTerm As String         '有効期限
 
     Public IsWorking As Boolean          ' 処理中
@@ -160,7 +160,6 @@ Partial Public Class frmMain
     Dim wd As Integer
     Dim hd As Integer
 
-    '21#
     Dim gMovetoTrashFlg As Integer
     Dim folderHierarchyOffset As Integer = 0
 
