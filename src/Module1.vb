@@ -277,7 +277,7 @@ Module Module1
                 Next
                 wkHead.Append("、欠番推定: ")
                 Dim shitarabaColumn As Integer = 0
-                For Each token As Integer In missTexts
+                For Each token As String In missTexts
                     If shitarabaColumn > 0 Then
                         wkHead.Append("、")
                         ' A line break follows the comma before every 25th item after the first.
@@ -287,7 +287,7 @@ Module Module1
                             wkHead.Append(vbCrLf)
                         End If
                     End If
-                    wkHead.Append(token.ToString())
+                    wkHead.Append(token)
                     shitarabaColumn += 1
                 Next
                 wkHead.Append(vbCrLf)

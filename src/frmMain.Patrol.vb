@@ -42,7 +42,7 @@ Partial Public Class frmMain
             txtThreadName.Text = ""
             txtSearch.Text = ""
             rtxtWResult.Text = ""
-            tbctl.SelectedIndex = 2
+            tbctl.SelectedTab = tbpg3
 
             ' This must run before any text is decoded with a legacy code page such as Shift_JIS.
             ' .NET 6 does not include those code pages by default.
@@ -239,11 +239,6 @@ Partial Public Class frmMain
                     bbsInfo.bbsName = extractedTitleFromHtml
                 End If
 
-                If String.IsNullOrEmpty(bbsInfo.bbsName) AndAlso
-   Not String.IsNullOrEmpty(extractedTitleFromHtml) Then
-                    bbsInfo.bbsName = extractedTitleFromHtml
-                End If
-
                 ' 同じ番号の .html をコピーして html に保存（保存先にすでにあれば上書き）
                 Try
                     Dim htmlSourcePath As String = Path.Combine(wrkPath, itemCount.ToString("D4") & ".html")
@@ -275,7 +270,7 @@ Partial Public Class frmMain
             TreeSettingUpd("")
             txtThread.Text = ""
 
-            tbctl.SelectedIndex = 2
+            tbctl.SelectedTab = tbpg3
 
             ' Status and count changes live only in memory until this write. Any exception before
             ' it discards them all.

@@ -78,7 +78,7 @@ Partial Public Class frmMain
 
     Private Sub LoadDataIntoDataGridView()
         ' JSONファイルからデータを読み込む
-        Dim bbsInfoList As New List(Of clsJson.bbsInfo)
+        Dim bbsInfoList As List(Of clsJson.bbsInfo)
         ' A missing file loads as an empty grid.
         If System.IO.File.Exists(jsonFilePath) Then
             bbsInfoList = clsJson.bbsInfo.ReadJson(jsonFilePath)
@@ -200,11 +200,11 @@ Partial Public Class frmMain
                 btnJsonDel.BackColor = Color.Gold
             Else
                 btnJsonDel.Enabled = False
-                btnJsonDel.BackColor = Color.FromArgb(&HE0, &HE0, &HE0)
+                btnJsonDel.BackColor = gEnabledFalseColor
             End If
         Else
             btnJsonDel.Enabled = False
-            btnJsonDel.BackColor = Color.FromArgb(&HE0, &HE0, &HE0)
+            btnJsonDel.BackColor = gEnabledFalseColor
         End If
     End Sub
     Private Sub btnJsonUpd_Click(sender As Object, e As EventArgs) Handles btnJsonUpd.Click
